@@ -1,0 +1,2 @@
+<%@ Page MasterPageFile="~/MasterPage.master" %>
+<asp:Content ContentPlaceHolderID="ContentPlaceHolder1" runat="server" />
