@@ -17,6 +17,18 @@ Public Class MasterPageTestes
         Assert.Contains(">7 - Ana</span>", Html)
         Assert.Contains("href=""PassWord.aspx""", Html)
 
+        ' Páginas abertas ao mesmo tempo: nenhuma lê o menu enquanto outra o apaga e volta a inserir.
+        Dim Paginas As New Concurrent.ConcurrentBag(Of String)
+        Dim Pedidos = Enumerable.Range(1, 4).Select(Function(i) New Threading.Thread(
+            Sub()
+                For j = 1 To 100
+                    Paginas.Add(Site.Anfitriao.Abrir("Default.aspx"))
+                Next
+            End Sub)).ToList()
+        Pedidos.ForEach(Sub(Pedido) Pedido.Start())
+        Pedidos.ForEach(Sub(Pedido) Pedido.Join())
+        Assert.All(Paginas, Sub(Pagina) Assert.Contains("href=""Condominios/Movimentos.aspx""", Pagina))
+
         Site.Anfitriao.NovaSessao("8", "Web Condominios", "0", Nothing)
         Html = Site.Anfitriao.Abrir("Default.aspx")
         Assert.Matches("title=""Alterar palavra chave""[^>]*disabled", Html)

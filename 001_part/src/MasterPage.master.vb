@@ -8,6 +8,7 @@ Partial Public Class MasterPage
     Private login As New RVirtual.Classes.login
     Public strFormEntrada As String = ""
     Public Timer As New System.Timers.Timer
+    Private Shared ReadOnly BloqueioMenus As New Object
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim Indice As Integer
@@ -41,6 +42,9 @@ Partial Public Class MasterPage
             If Me.Menu1.Items.Count = 0 Then
                 login.getLogin("")
 
+                ' Rows below are deleted and inserted again on every build. One request at a time
+                ' runs them and reads the menu, so no request reads it half rebuilt.
+                SyncLock BloqueioMenus
                 ''Adicionar opções -Configuração, -Intervenções e -Ferramentas;
                 strSQL = "Insert into fixaOpcoesMenus(OpcaoMenu, Descricao, DescricaoCurta,  Form, Icon, BarraMenu, SubBarraMenu,  Aplicacao, Modulo, LinhasPagina)" & _
                         " values( 421, 'Configuração Geral', 'Configuração', 'ConfiguracaoGeral.aspx', 'Config2.png', 1, " & BarraMenu & ", 'CronosWeb', '', 0)"
@@ -370,6 +374,7 @@ Partial Public Class MasterPage
                 ' option. With several such rows, Top 1 without Order By does not fix which one is
                 ' used.
                 Dados = LigacaoFastOLEDB.FastExecReader(strSQL)
+                End SyncLock
 
                 'adicionar menus a Me.Menu1.Items
                 Indice = 0
