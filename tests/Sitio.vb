@@ -13,7 +13,7 @@ Public Class Sitio
     Public ReadOnly Anfitriao As Anfitriao
 
     Public Sub New(ByVal LinhasTeste As String)
-        Dim Origem As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "001_part", "src")
+        Dim Origem As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src")
 
         Pasta = Path.Combine(Path.GetTempPath(), "cronos-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(Pasta, "bin"))
