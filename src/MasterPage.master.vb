@@ -467,7 +467,7 @@ Partial Public Class MasterPage
 
                 ' The name is shown only when the login object's user matches the session user.
                 ' Otherwise the label keeps its markup text.
-                If login.IDUtilizador <> "" And CType(login.IDUtilizador, String) = System.Web.HttpContext.Current.Session("IDUtilizador") Then
+                If login.IDUtilizador <> "" And login.IDUtilizador = System.Web.HttpContext.Current.Session("IDUtilizador") Then
                     txtUtilizadorActual.Text = login.IDUtilizador & " - " & login.Nome
                 End If
             End If

@@ -3,7 +3,7 @@ Imports Microsoft.VisualBasic
 Friend Class SQLiteConnection
     Private connString As String
     Public Sub New(ByVal connString As String)
-        ' Kept exactly as given; Nothing or an empty string is accepted.
+        ' Nothing or an empty string is accepted.
         Me.connString = connString
     End Sub
 End Class
